@@ -1,0 +1,3 @@
+Partial Public Class eroare
+    Inherits System.Web.UI.Page
+End Class
