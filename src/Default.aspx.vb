@@ -41,9 +41,6 @@ Partial Public Class _Default
         End Get
 
     End Property
-    Private Function sqltext(ByVal v As Object) As String
-        Return Replace(v & "", "'", "''")
-    End Function
     Private Function GEN_ZoomSocietati(ByVal denumire_societate As String) As DataSet
         Dim tmpsql As New sql(scon)
         tmpsql.l = l_mesaj
