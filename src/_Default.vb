@@ -218,4 +218,57 @@ Partial Public Class _Default
         End Try
         rap2()
     End Sub
+
+    'printeaza raportul trimis de aplicatie
+    Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        Dim suma As String = ""
+        For Each k As String In Request.Form.AllKeys
+            If k.EndsWith("_printare_raport") Then
+                Dim x As String = k.Substring(0, k.Length - 16)
+                raport(x)
+                l_parametrii.Text = Request.Form(x & "_printare_parametrii")
+                suma = Request.Form(x & "_printare_suma")
+            End If
+        Next
+        If Request.Form("sessions_id") <> "" Then l_session_id.Text = Request.Form("sessions_id")
+        If l_session_id.Text = "" Then Server.Transfer("eroare.aspx")
+        Session("sessions_id") = l_session_id.Text
+        Session("decript") = l_info.Text
+        'raport de inventar ales in zoom.aspx
+        Dim nume_raport As String = l_numeraport.Text
+        If nume_raport = "zoom_STC" Then
+            If Request.Form("zoom_printare_raport") = "" OrElse Session("numeraport") & "" = "" Then Response.Redirect("zoom.aspx")
+            nume_raport = "Stocuri\" & Session("numeraport")
+        End If
+        If l_parametrii.Text <> "" Then a.AddRange(l_parametrii.Text.Split("~"))
+        'raport cu date din procedura: functia cu numele ei
+        Dim proc As ArrayList = nume(nume_raport)
+        Dim f As Reflection.MethodInfo = Nothing
+        If proc.Count > 0 Then f = GetType(_Default).GetMethod(Replace(proc(0), "crm_problema_sel_raport", "crm_probleme_sel_raport"), Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        If f Is Nothing OrElse f.ReturnType IsNot GetType(DataSet) Then
+            incarcare(nume_raport)
+        Else
+            Dim v As Object = a
+            Select Case f.Name
+                Case "CNT_BalAnalitic", "CNT_BalInversa", "STC_RaportStocFizicLista"
+                    v = Join(a.ToArray(), ",")
+                Case Else
+                    Dim t As Type = f.GetParameters()(0).ParameterType
+                    If t IsNot GetType(ArrayList) Then v = Convert.ChangeType(a(0), t)
+            End Select
+            r.SetDataSource(f.Invoke(Me, {v}))
+            For i = 0 To a.Count - 1
+                parami(i, a(i))
+            Next
+            rap2()
+        End If
+        For Each ff As FormulaFieldDefinition In r.DataDefinition.FormulaFields
+            Select Case ff.Name
+                Case "banca" : formula(ff.Name, banca())
+                Case "cont" : formula(ff.Name, cont())
+                Case "furnizor" : formula(ff.Name, crm_furnizor())
+                Case "suma_litere" : If suma <> "" Then formula(ff.Name, strsuma(suma))
+            End Select
+        Next
+    End Sub
 End Class
