@@ -10,26 +10,24 @@ Partial Public Class zoom
     End Sub
     Private Sub listafisiere(ByVal cale As String, ByVal filtru As String)
         Dim cale_totala As String
-        ' Files are listed only on first load.
-        If Not Page.IsPostBack Then
-            Dim info As String = inc.decript(Session("decript"))
-            Dim path As String
-            Dim direct As DirectoryInfo
+        ' Files are listed on each load, so that paging rebinds them.
+        Dim info As String = inc.decript(Session("decript"))
+        Dim path As String
+        Dim direct As DirectoryInfo
 
-            ' The decrypted session string must hold at least three "~"-separated fields, the
-            ' third shaped like "key=folder"; otherwise indexing throws.
-            Dim infodatabase() As String = info.Split("~")
-            Dim i As String = infodatabase(2)
+        ' The decrypted session string must hold at least three "~"-separated fields, the
+        ' third shaped like "key=folder"; otherwise indexing throws.
+        Dim infodatabase() As String = info.Split("~")
+        Dim i As String = infodatabase(2)
 
-            Dim database() As String = i.Split("=")
-            path = database(1)
+        Dim database() As String = i.Split("=")
+        path = database(1)
 
-            ' Resolves to the page's folder, then Rapoarte, the company folder and Stocuri.
-            cale_totala = Server.MapPath("") & "\Rapoarte\" & path & cale
-            direct = New DirectoryInfo(cale_totala)
-            GridView2.DataSource = direct.GetFiles(filtru)
-            GridView2.DataBind()
-        End If
+        ' Resolves to the page's folder, then Rapoarte, the company folder and Stocuri.
+        cale_totala = Server.MapPath("") & "\Rapoarte\" & path & cale
+        direct = New DirectoryInfo(cale_totala)
+        GridView2.DataSource = direct.GetFiles(filtru)
+        GridView2.DataBind()
     End Sub
     Private Sub afisraport(ByVal s As String)
         Label8.Text = s
