@@ -19,7 +19,7 @@ start() {
   mkdir -p $run
   MONO_IOMAP=all nohup mono stubs/SqlServer/bin/Debug/net48/SqlServer.exe src/Web.config >$run/sql.log 2>&1 &
   echo $! >$run/sql.pid
-  (cd src && MONO_IOMAP=all nohup fastcgi-mono-server4 --applications=/:. --socket=tcp:127.0.0.1:9001 >$run/fastcgi.log 2>&1 & echo $! >$run/fastcgi.pid)
+  (cd src; MONO_IOMAP=all nohup fastcgi-mono-server4 --applications=/:. --socket=tcp:127.0.0.1:9001 >$run/fastcgi.log 2>&1 & echo $! >$run/fastcgi.pid)
   cat >$run/nginx.conf <<CONF
 pid $run/nginx.pid;
 error_log $run/nginx.log;
@@ -45,7 +45,7 @@ CONF
 
 stop() {
   nginx -p $run -c $run/nginx.conf -s stop 2>/dev/null || true
-  for p in fastcgi sql; do [ -f $run/$p.pid ] && kill $(cat $run/$p.pid) 2>/dev/null; rm -f $run/$p.pid; done
+  for p in fastcgi sql; do [ -f $run/$p.pid ] && kill $(cat $run/$p.pid) 2>/dev/null || true; rm -f $run/$p.pid; done
   return 0
 }
 
