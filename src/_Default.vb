@@ -224,7 +224,7 @@ Partial Public Class _Default
         Dim suma As String = ""
         For Each k As String In Request.Form.AllKeys
             If k.EndsWith("_printare_raport") Then
-                Dim x As String = k.Substring(0, k.Length - 16)
+                Dim x As String = k.Replace("_printare_raport", "")
                 raport(x)
                 l_parametrii.Text = Request.Form(x & "_printare_parametrii")
                 suma = Request.Form(x & "_printare_suma")
