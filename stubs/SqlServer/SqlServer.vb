@@ -52,7 +52,7 @@ Module SqlServer
                     trimite(s, r.ToArray())
                 Loop
             End Using
-        Catch ex As Exception When TypeOf ex Is IO.IOException OrElse TypeOf ex Is IO.EndOfStreamException
+        Catch ex As IO.IOException
         End Try
     End Sub
 
