@@ -134,6 +134,7 @@ Partial Public Class _Default
             r.Load(cale)
         Catch ex As CrystalDecisions.CrystalReports.Engine.LoadSaveReportException
             util.m1(ex.ToString(), l_mesaj)
+            Exit Sub
         End Try
         Try
             DoCRLogin(r)
@@ -168,6 +169,7 @@ Partial Public Class _Default
             r.Load(cale)
         Catch ex As CrystalDecisions.CrystalReports.Engine.LoadSaveReportException
             util.m1(ex.ToString(), l_mesaj)
+            Return New ArrayList
         End Try
         Dim o As New ApplyCRLogin
         Dim z As New ArrayList

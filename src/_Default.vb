@@ -28,7 +28,7 @@ Partial Public Class _Default
     Private Function sqlnum(ByVal v As Object) As String
         Dim t As String = Trim("" & v)
         Dim d As Double
-        If Double.TryParse(t, NumberStyles.Float, CultureInfo.InvariantCulture, d) OrElse Regex.IsMatch(t, "^\w*$") Then
+        If Double.TryParse(t, NumberStyles.Float, CultureInfo.InvariantCulture, d) OrElse Regex.IsMatch(t, "^\w+$") Then
             Return t
         End If
         Throw New ArgumentException("Valoare numerica invalida: " & t)
@@ -41,7 +41,7 @@ Partial Public Class _Default
         ' raport ds
         Dim cmdzi As String = "exec uv_raport_ag_status_pe_flux_zile  " & sqlnum(a(0)) & "," & sqlnum(a(1)) & ",'" & sqltext(a(2)) & "','" & sqltext(a(3)) & "'"
         ds = s.sqlset(cmdzi)
-        ds.Tables(0).TableName = "uv_raport_ag_status_pe_flux_zile"
+        If ds.Tables.Count > 0 Then ds.Tables(0).TableName = "uv_raport_ag_status_pe_flux_zile"
         Return ds
     End Function
     Private Function uv_raport_ag_status_pe_flux(ByVal a As ArrayList) As DataSet
@@ -51,7 +51,7 @@ Partial Public Class _Default
         ' raport ds
         Dim cmdzi As String = "exec uv_raport_ag_status_pe_flux  " & sqlnum(a(0)) & "," & sqlnum(a(1)) & ",'" & sqltext(a(2)) & "','" & sqltext(a(3)) & "'"
         ds = s.sqlset(cmdzi)
-        ds.Tables(0).TableName = "uv_raport_ag_status_pe_flux"
+        If ds.Tables.Count > 0 Then ds.Tables(0).TableName = "uv_raport_ag_status_pe_flux"
         Return ds
     End Function
 
@@ -62,7 +62,7 @@ Partial Public Class _Default
         ' raport ds
         Dim cmdzi As String = "exec uv_raport_status_afaceri  " & sqlnum(a(0)) & "," & sqlnum(a(1)) & ",'" & sqltext(a(2)) & "','" & sqltext(a(3)) & "'"
         ds = s.sqlset(cmdzi)
-        ds.Tables(0).TableName = "uv_raport_status_afaceri"
+        If ds.Tables.Count > 0 Then ds.Tables(0).TableName = "uv_raport_status_afaceri"
         Return ds
     End Function
 
@@ -74,7 +74,7 @@ Partial Public Class _Default
         ' raport ds
         Dim cmdzi As String = "exec uv_selectie_tinte  " & sqlnum(a(0)) & ",0,10000000,NULL"
         ds = s.sqlset(cmdzi)
-        ds.Tables(0).TableName = "uv_selectie_tinte"
+        If ds.Tables.Count > 0 Then ds.Tables(0).TableName = "uv_selectie_tinte"
         Return ds
     End Function
 
@@ -90,7 +90,7 @@ Partial Public Class _Default
         Catch ex As Exception
             m1(ex.ToString, l_mesaj)
         End Try
-        ds.Tables(0).TableName = "crm_problema_sel_raport"
+        If ds.Tables.Count > 0 Then ds.Tables(0).TableName = "crm_problema_sel_raport"
         Return ds
     End Function
 
@@ -99,7 +99,7 @@ Partial Public Class _Default
         s.l = l_mesaj
         Dim ds As New DataSet
         ds = s.sqlset("exec front_zoom_agenti '" & sqltext(denumire_agent) & "'")
-        ds.Tables(0).TableName = "agenti"
+        If ds.Tables.Count > 0 Then ds.Tables(0).TableName = "agenti"
         Return ds
     End Function
 
@@ -143,9 +143,9 @@ Partial Public Class _Default
         ' separator zecimal
         s = s.ToString
         Dim zecimale As Decimal
-        a_suma = s.Split(sep_zec)
+        a_suma = (s & sep_zec).Split(sep_zec)
         ' formatez textul
-        zecimale = Math.Round(CDec(a_suma(1)), 2)
+        zecimale = Math.Round(CDec((a_suma(1) & "00").Substring(0, 2)), 2)
         Select Case zecimale
             Case 0
                 fraza_zecimale = ""

@@ -112,6 +112,10 @@ Public Class Site
         Dim h As String = posteaza(f)
         Assert.Contains("<td>banca</td><td>'BCR'</td></tr><tr><th>formula</th><td>cont</td><td>'RO49'</td></tr><tr><th>formula</th><td>furnizor</td><td>'FIRMA2'</td>", h)
         Assert.Contains("<td>suma_litere</td><td>'o mie doua sute treizeci si patru lei si cincizeci si sase bani'</td>", h)
+        f("app_printare_suma") = "12,5"
+        Assert.Contains("<td>suma_litere</td><td>'doisprezece lei si cincizeci bani'</td>", posteaza(f))
+        f("app_printare_suma") = "12"
+        Assert.Contains("<td>suma_litere</td><td>'doisprezece lei '</td>", posteaza(f))
         f("app_printare_info") = info("FIRMA2", "0")
         Assert.Contains("<td>banca</td><td>''</td>", posteaza(f))
     End Sub
