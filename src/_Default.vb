@@ -41,7 +41,7 @@ Partial Public Class _Default
         ' raport ds
         Dim cmdzi As String = "exec uv_raport_ag_status_pe_flux_zile  " & sqlnum(a(0)) & "," & sqlnum(a(1)) & ",'" & sqltext(a(2)) & "','" & sqltext(a(3)) & "'"
         ds = s.sqlset(cmdzi)
-        If ds.Tables.Count > 0 Then ds.Tables(0).TableName = "uv_raport_ag_status_pe_flux_zile"
+        ds.Tables(0).TableName = "uv_raport_ag_status_pe_flux_zile"
         Return ds
     End Function
     Private Function uv_raport_ag_status_pe_flux(ByVal a As ArrayList) As DataSet
@@ -51,7 +51,7 @@ Partial Public Class _Default
         ' raport ds
         Dim cmdzi As String = "exec uv_raport_ag_status_pe_flux  " & sqlnum(a(0)) & "," & sqlnum(a(1)) & ",'" & sqltext(a(2)) & "','" & sqltext(a(3)) & "'"
         ds = s.sqlset(cmdzi)
-        If ds.Tables.Count > 0 Then ds.Tables(0).TableName = "uv_raport_ag_status_pe_flux"
+        ds.Tables(0).TableName = "uv_raport_ag_status_pe_flux"
         Return ds
     End Function
 
@@ -62,7 +62,7 @@ Partial Public Class _Default
         ' raport ds
         Dim cmdzi As String = "exec uv_raport_status_afaceri  " & sqlnum(a(0)) & "," & sqlnum(a(1)) & ",'" & sqltext(a(2)) & "','" & sqltext(a(3)) & "'"
         ds = s.sqlset(cmdzi)
-        If ds.Tables.Count > 0 Then ds.Tables(0).TableName = "uv_raport_status_afaceri"
+        ds.Tables(0).TableName = "uv_raport_status_afaceri"
         Return ds
     End Function
 
@@ -74,7 +74,7 @@ Partial Public Class _Default
         ' raport ds
         Dim cmdzi As String = "exec uv_selectie_tinte  " & sqlnum(a(0)) & ",0,10000000,NULL"
         ds = s.sqlset(cmdzi)
-        If ds.Tables.Count > 0 Then ds.Tables(0).TableName = "uv_selectie_tinte"
+        ds.Tables(0).TableName = "uv_selectie_tinte"
         Return ds
     End Function
 
@@ -99,7 +99,7 @@ Partial Public Class _Default
         s.l = l_mesaj
         Dim ds As New DataSet
         ds = s.sqlset("exec front_zoom_agenti '" & sqltext(denumire_agent) & "'")
-        If ds.Tables.Count > 0 Then ds.Tables(0).TableName = "agenti"
+        ds.Tables(0).TableName = "agenti"
         Return ds
     End Function
 

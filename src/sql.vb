@@ -17,6 +17,8 @@ Public Class sql
             End Using
         Catch ex As SqlException
             m1(ex.Message, l)
+            'o tabela goala, pe care apelantii o numesc
+            If ds.Tables.Count = 0 Then ds.Tables.Add()
         End Try
         Return ds
     End Function
