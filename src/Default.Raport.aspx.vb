@@ -12,17 +12,15 @@ Partial Public Class _Default
     Implements System.Web.SessionState.IRequiresSessionState
 
     Public Function decript(ByVal s As String) As String
-        Dim grp, ch1 As String
+        Dim ch1 As String
         Dim L, x As Long
         Dim ch As String = System.Configuration.ConfigurationManager.AppSettings("cript")
         Dim retVal As String = ""
 
-        grp = s
-        Dim elemente() As String = grp.Split(".")
+        Dim elemente() As String = s.Split(".")
         L = elemente.Length
         For i = 0 To L - 1
-            ch1 = elemente(i)
-            x = CLng(i Mod Len(ch) + 1)
+            x = i Mod Len(ch) + 1
             ch1 = Mid(ch, x, 1)
             ch1 = ((2 ^ 8 + (elemente(i)) - Asc(ch1)) Mod 2 ^ 8)
             retVal = retVal + Chr(ch1)
@@ -33,14 +31,12 @@ Partial Public Class _Default
     Public Function coduser() As Int16
         tmp = decript(l_info.Text).Split("~")
         Dim t() As String = tmp(0).Split("=")
-        Dim cod As Int16 = t(1)
-        Return cod
+        Return t(1)
     End Function
     Public Function db_name() As String
         tmp = decript(l_info.Text).Split("~")
         Dim t() As String = tmp(2).Split("=")
-        Dim nume_db As String = t(1)
-        Return nume_db
+        Return t(1)
     End Function
 
     Public Sub DoCRLogin(ByRef oRpt As ReportDocument)
@@ -172,12 +168,9 @@ Partial Public Class _Default
             Return New ArrayList
         End Try
         Dim o As New ApplyCRLogin
-        Dim z As New ArrayList
-        z = o.numeprocedura(r)
-        Return z
+        Return o.numeprocedura(r)
     End Function
     Public Sub er(ByRef ex As CrystalDecisions.CrystalReports.Engine.LoadSaveReportException)
         util.m1(ex.ToString(), l_mesaj)
-        Exit Sub
     End Sub
 End Class

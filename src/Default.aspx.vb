@@ -81,7 +81,7 @@ Partial Public Class _Default
 
         outp = ",@p13 output,@p14 output,@p15 output,@p16 output,@p17 output,@p18 output,@p19 output"
 
-        d = tmpsql.sqlset(declar + "exec STC_RaportStocFizicLista " & CStr(parametrii) + outp + " select @p13 as totalcantramasa, @p14 as totalcantcondramasa, @p15 as totalcantsec,@p16 as totalgreutate , @p17 as totalvolum , @p18 as totalvalint, @p19 as totalvalvanz")
+        d = tmpsql.sqlset(declar + "exec STC_RaportStocFizicLista " & parametrii + outp + " select @p13 as totalcantramasa, @p14 as totalcantcondramasa, @p15 as totalcantsec,@p16 as totalgreutate , @p17 as totalvolum , @p18 as totalvalint, @p19 as totalvalvanz")
         Return d
     End Function
     Private Function CNT_BalInversa(ByVal parametrii As String) As DataSet

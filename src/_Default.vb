@@ -141,7 +141,6 @@ Partial Public Class _Default
         Dim a_suma() As String
         sep_zec = ConfigurationManager.AppSettings("separatorzecimal")
         ' separator zecimal
-        s = s.ToString
         Dim zecimale As Decimal
         a_suma = (s & sep_zec).Split(sep_zec)
         ' formatez textul

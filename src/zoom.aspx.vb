@@ -34,9 +34,7 @@ Partial Public Class zoom
         Label8.Visible = True
     End Sub
     Public Sub selraport(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim i As Int64
-        i = GridView2.SelectedIndex
-        Session("numeraport") = GridView2.Rows.Item(i).Cells.Item(0).Text
+        Session("numeraport") = GridView2.Rows.Item(GridView2.SelectedIndex).Cells.Item(0).Text
         Server.Transfer("default.aspx")
     End Sub
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
