@@ -46,7 +46,7 @@ Partial Public Class _Default
         tmpsql.l = l_mesaj
         Dim d As New DataSet
         d = tmpsql.sqlset("exec GEN_ZoomSocietati '%',0,'" & sqltext(denumire_societate) & "','','%',1")
-        d.Tables(0).TableName() = "firma"
+        d.Tables(0).TableName = "firma"
         Session("dataset") = d
         Return d
     End Function
@@ -56,16 +56,16 @@ Partial Public Class _Default
         tmpsql.l = l_mesaj
         Dim d As New DataSet
         d = tmpsql.sqlset("exec GEN_SelectieCodFirmaAviz " & nrintaviz)
-        d.Tables(0).TableName() = "client"
+        d.Tables(0).TableName = "client"
         Session("client") = d
         Return d
     End Function
 
     Private Function CNT_BalAnalitic(ByVal parametrii As String) As DataSet
-        Dim sql As New sql(scon)
-        sql.l = l_mesaj
+        Dim tmpsql As New sql(scon)
+        tmpsql.l = l_mesaj
         Dim ds As DataSet
-        ds = sql.sqlset("exec CNT_BalAnalitic " & parametrii)
+        ds = tmpsql.sqlset("exec CNT_BalAnalitic " & parametrii)
         Return ds
     End Function
     Private Function STC_RaportStocFizicLista(ByVal parametrii As String) As DataSet
@@ -85,10 +85,10 @@ Partial Public Class _Default
         Return d
     End Function
     Private Function CNT_BalInversa(ByVal parametrii As String) As DataSet
-        Dim sql As New sql(scon)
-        sql.l = l_mesaj
+        Dim tmpsql As New sql(scon)
+        tmpsql.l = l_mesaj
         Dim ds As DataSet
-        ds = sql.sqlset("exec CNT_BalInversa " & parametrii)
+        ds = tmpsql.sqlset("exec CNT_BalInversa " & parametrii)
         Return ds
     End Function
     Private Function VNZ_SelNrAvizFact(ByVal nrintdoc As Long) As DataSet
@@ -170,7 +170,7 @@ Partial Public Class _Default
         ",'" & sqltext(a.Item(2)) & "','" & sqltext(a.Item(3)) & "'," & a.Item(4) & "," & a.Item(5) & _
          ",'" & sqltext(a.Item(6)) & "','" & sqltext(a.Item(7)) & "','" & sqltext(a.Item(8)) & "','" & sqltext(a.Item(9)) & "','" & sqltext(a.Item(10)) & "','" & sqltext(a.Item(11)) & "','" & sqltext(a.Item(12)) & "','" & sqltext(a.Item(13)) & "','" & sqltext(a.Item(14)) & "','" & sqltext(a.Item(15)) & "',0"
         ds = tmpsql.sqlset(cautare)
-        ds.Tables(0).TableName() = "front_vizualizare_bonuri"
+        ds.Tables(0).TableName = "front_vizualizare_bonuri"
 
 
         Return ds
@@ -186,7 +186,7 @@ Partial Public Class _Default
         ",'" & sqltext(a.Item(2)) & "','" & sqltext(a.Item(3)) & "'," & a.Item(4) & "," & a.Item(5) & _
          ",'" & sqltext(a.Item(6)) & "','" & sqltext(a.Item(7)) & "','" & sqltext(a.Item(8)) & "','" & sqltext(a.Item(9)) & "','" & sqltext(a.Item(10)) & "','" & sqltext(a.Item(11)) & "','" & sqltext(a.Item(12)) & "','" & sqltext(a.Item(13)) & "','" & sqltext(a.Item(14)) & "','" & sqltext(a.Item(15)) & "'," & a.Item(16)
         ds = tmpsql.sqlset(cautare)
-        ds.Tables(0).TableName() = "front_vizualizare_bonuri_articole"
+        ds.Tables(0).TableName = "front_vizualizare_bonuri_articole"
 
 
         Return ds
@@ -201,7 +201,7 @@ Partial Public Class _Default
         cautare = "exec crm_rpt_rapoartec_grupare_clienti_departamente_useri " & "'" & sqltext(a.Item(0)) & "','" & sqltext(a.Item(1)) & "','" & sqltext(a.Item(2)) & "','" & sqltext(a.Item(3)) & "'"
 
         ds = tmpsql.sqlset(cautare)
-        ds.Tables(0).TableName() = "crm_rpt_rapoartec_grupare_clienti_departamente_useri"
+        ds.Tables(0).TableName = "crm_rpt_rapoartec_grupare_clienti_departamente_useri"
 
 
         Return ds
@@ -215,7 +215,7 @@ Partial Public Class _Default
         cautare = "exec crm_rpt_rapoartec_realizari_agenti 1," & a.Item(0) & ",'" & sqltext(a.Item(1)) & "'"
 
         ds = tmpsql.sqlset(cautare)
-        ds.Tables(0).TableName() = "crm_rpt_rapoartec_realizari_agenti"
+        ds.Tables(0).TableName = "crm_rpt_rapoartec_realizari_agenti"
 
 
         Return ds
@@ -229,7 +229,7 @@ Partial Public Class _Default
         cautare = "exec crm_rpt_rapoartec_realizari_agenti2 " & a.Item(0) & ",'" & sqltext(a.Item(1)) & "'"
 
         ds = tmpsql.sqlset(cautare)
-        ds.Tables(0).TableName() = "crm_rpt_rapoartec_realizari_agenti2"
+        ds.Tables(0).TableName = "crm_rpt_rapoartec_realizari_agenti2"
 
 
         Return ds
@@ -244,7 +244,7 @@ Partial Public Class _Default
         cautare = "exec crm_rpt_rapoartec_grupare_useri_nivel '" & sqltext(a.Item(0)) & "','" & sqltext(a.Item(1)) & "','" & sqltext(a.Item(2)) & "'"
 
         ds = tmpsql.sqlset(cautare)
-        ds.Tables(0).TableName() = "crm_rpt_rapoartec_grupare_useri_nivel"
+        ds.Tables(0).TableName = "crm_rpt_rapoartec_grupare_useri_nivel"
 
 
         Return ds
@@ -256,7 +256,7 @@ Partial Public Class _Default
         Dim cautare As String
         cautare = "exec uv_selectie_persoane  '" & sqltext(a.Item(0)) & "','" & sqltext(a.Item(1)) & "','" & sqltext(a.Item(2)) & "','" & sqltext(a.Item(3)) & "',0,10000000,NULL"
         ds = tmpsql.sqlset(cautare)
-        ds.Tables(0).TableName() = "uv_selectie_persoane"
+        ds.Tables(0).TableName = "uv_selectie_persoane"
         Return ds
     End Function
     Private Function crm_raport_lunar(ByVal a As ArrayList) As DataSet
@@ -266,7 +266,7 @@ Partial Public Class _Default
         Dim cautare As String
         cautare = "exec crm_raport_lunar  '" & sqltext(a.Item(0)) & "'," & a.Item(1) & ",'" & sqltext(a.Item(2)) & "','" & sqltext(a.Item(3)) & "'"
         ds = tmpsql.sqlset(cautare)
-        ds.Tables(0).TableName() = "crm_raport_lunar"
+        ds.Tables(0).TableName = "crm_raport_lunar"
         Return ds
     End Function
     Private Function crm_rapoarte_cetateni_selectie_1(ByVal a As ArrayList) As DataSet
@@ -276,7 +276,7 @@ Partial Public Class _Default
         Dim cautare As String
         cautare = "exec crm_rapoarte_cetateni_selectie_1  " & a.Item(0) & ",'" & sqltext(a.Item(1)) & "','" & sqltext(a.Item(2)) & "'"
         ds = tmpsql.sqlset(cautare)
-        ds.Tables(0).TableName() = "crm_rapoarte_cetateni_selectie_1"
+        ds.Tables(0).TableName = "crm_rapoarte_cetateni_selectie_1"
         Return ds
     End Function
 
@@ -287,7 +287,7 @@ Partial Public Class _Default
         Dim cautare As String
         cautare = "exec crm_rapoarte_registru  '" & sqltext(a.Item(0)) & "','" & sqltext(a.Item(1)) & "'"
         ds = tmpsql.sqlset(cautare)
-        ds.Tables(0).TableName() = "crm_rapoarte_registru"
+        ds.Tables(0).TableName = "crm_rapoarte_registru"
         Return ds
     End Function
 
@@ -298,7 +298,7 @@ Partial Public Class _Default
         Dim cautare As String
         cautare = "exec crm_selectie_clienti  '" & sqltext(a.Item(0)) & "','" & sqltext(a.Item(1)) & "',0,10000000,NULL"
         ds = tmpsql.sqlset(cautare)
-        ds.Tables(0).TableName() = "crm_selectie_crm"
+        ds.Tables(0).TableName = "crm_selectie_crm"
         Return ds
     End Function
 
@@ -309,7 +309,7 @@ Partial Public Class _Default
         Dim cautare As String
         cautare = "exec uv_selectie_organizatii  '" & sqltext(a.Item(0)) & "','" & sqltext(a.Item(1)) & "','" & sqltext(a.Item(2)) & "','" & sqltext(a.Item(3)) & "',0,10000000,NULL"
         ds = tmpsql.sqlset(cautare)
-        ds.Tables(0).TableName() = "uv_selectie_organizatii"
+        ds.Tables(0).TableName = "uv_selectie_organizatii"
         Return ds
     End Function
 
@@ -320,7 +320,7 @@ Partial Public Class _Default
         Dim cautare As String
         cautare = "exec uv_selectie_activitati  " & a.Item(0) & ",'" & sqltext(a.Item(1)) & "'," & a.Item(2) & "," & a.Item(3) & ",'" & sqltext(a.Item(4)) & "', 0,10000000,NULL"
         ds = tmpsql.sqlset(cautare)
-        ds.Tables(0).TableName() = "uv_selectie_activitati"
+        ds.Tables(0).TableName = "uv_selectie_activitati"
         Return ds
     End Function
 
