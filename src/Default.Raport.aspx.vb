@@ -41,7 +41,7 @@ Partial Public Class _Default
 
     Public Sub DoCRLogin(ByRef oRpt As ReportDocument)
 
-        Dim ApplyCRLogin As New ApplyCRLogin
+        Dim login As New ApplyCRLogin
         '' se efectueaza ajustarea logonului si parolei pentru fiecare subraport
         '' care nu este foreign si se aplica la rap in cazul in care exista
         Dim k As Integer
@@ -80,11 +80,11 @@ Partial Public Class _Default
                 dsn = ""
         End Select
 
-        ApplyCRLogin._dbName = db
-        ApplyCRLogin._passWord = pass
-        ApplyCRLogin._serverName = dsn
-        ApplyCRLogin._userID = log
-        ApplyCRLogin.ApplyInfo(oRpt)
+        login._dbName = db
+        login._passWord = pass
+        login._serverName = dsn
+        login._userID = log
+        login.ApplyInfo(oRpt)
         Dim cate As Integer = oRpt.Subreports.Count
         If oRpt.FileName = "rassdk://" & System.Configuration.ConfigurationManager.AppSettings("cale") & db & "\Vanzari\VNZ_ChitTipDoc.rpt" Then
 
@@ -94,13 +94,12 @@ Partial Public Class _Default
             Else
                 If cate > 0 Then
                     For k = 0 To cate - 1
-                        ApplyCRLogin.ApplyInfo(oRpt.Subreports.Item(k))
+                        login.ApplyInfo(oRpt.Subreports.Item(k))
                     Next
 
                 End If
             End If
         End If
-        ApplyCRLogin = Nothing
     End Sub
     Private Function cale_raport(ByVal db As String, ByVal x As String) As String
         If String.IsNullOrEmpty(db) OrElse db = "." OrElse db = ".." OrElse db.IndexOfAny(System.IO.Path.GetInvalidFileNameChars()) >= 0 Then

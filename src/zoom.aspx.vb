@@ -18,9 +18,9 @@ Partial Public Class zoom
         ' The decrypted session string must hold at least three "~"-separated fields, the
         ' third shaped like "key=folder"; otherwise indexing throws.
         Dim infodatabase() As String = info.Split("~")
-        Dim i As String = infodatabase(2)
+        Dim campbaza As String = infodatabase(2)
 
-        Dim database() As String = i.Split("=")
+        Dim database() As String = campbaza.Split("=")
         path = database(1)
 
         ' Resolves to the page's folder, then Rapoarte, the company folder and Stocuri.
